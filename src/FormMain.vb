@@ -79,7 +79,7 @@ Public Class FormMain
         Dim barr As List(Of String) = New List(Of String)
         Const mainKey As String = "SOFTWARE\Microsoft\NET Framework Setup\NDP\"
         Try
-            Using pRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, "").OpenSubKey(mainKey)
+            Using pRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(mainKey)
 
                 'this code scans for all registry key folders who's name begins with 'v'
                 'for each such folder (i.e. v2.0.50727) it will open it check for different possible registry values
