@@ -166,7 +166,7 @@ Public Class KWHash
         ' The upper bound is LargeFileBufferSize, so the array holds LargeFileBufferSize + 1
         ' bytes, a whole number of MiB.
         Dim readBuffer As Byte() = New Byte(Me.LargeFileBufferSize) {}
-        Dim bufferLength As Integer = readBuffer.GetUpperBound(0)
+        Dim bufferLength As Integer = readBuffer.Length
         Dim hashes As List(Of Byte()) = New List(Of Byte())
         Dim hash As Byte()
 
