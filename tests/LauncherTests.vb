@@ -71,6 +71,19 @@ Public Class LauncherTests
     End Sub
 
     <Fact>
+    Public Sub FailedDotNet4InstallOffersTheReboot()
+        ' A served program that writes no installation log stands for an installer that failed.
+        Dim dotNet4 = IO.Directory.CreateDirectory(IO.Path.Combine(dir, "served/download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8")).FullName
+        IO.File.Copy(IO.Path.Combine(root, "stubs/DTISQLInstaller/bin/Debug/net48/DTISQLInstaller.exe"), IO.Path.Combine(dotNet4, "dotNetFx40_Client_x86_x64.exe"))
+        Dim shutdownLog = IO.Path.Combine(root, "stubs/Shutdown/bin/Debug/net48/shutdown.log")
+        IO.File.Delete(shutdownLog)
+
+        Assert.Equal(1, Launch(served:=IO.Path.Combine(dir, "served"), answerAfter:=".NET 4 installation failed"))
+        Assert.Contains("User selected to reboot", AppFile("MelviDor.log"))
+        Assert.Contains("shutdown /r /t 1", IO.File.ReadAllText(shutdownLog))
+    End Sub
+
+    <Fact>
     Public Sub MissingDotNet2EndsTheRun()
         Dim registry = IO.Path.Combine(dir, "registry")
         Process.Start("cp", String.Format("-r ""{0}/stubs/registry"" ""{1}""", root, registry)).WaitForExit()
