@@ -33,6 +33,12 @@ Public Class LauncherTests
         End Using
     End Function
 
+    ' Puts a built program of the repository at the .NET 4 installer's URL path under served.
+    Private Sub ServeAsDotNet4Installer(ByVal served As String, ByVal program As String)
+        Dim folder = IO.Directory.CreateDirectory(IO.Path.Combine(served, "download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8")).FullName
+        IO.File.Copy(IO.Path.Combine(root, program), IO.Path.Combine(folder, "dotNetFx40_Client_x86_x64.exe"))
+    End Sub
+
     <Fact>
     Public Sub FullRunInstallsThenSecondRunUsesTheVerifiedCopy()
         Assert.Equal(0, Launch())
@@ -57,8 +63,7 @@ Public Class LauncherTests
     <Fact>
     Public Sub InstallerThatFailsItsHashIsDeleted()
         Dim served = IO.Path.Combine(dir, "served")
-        Dim dotNet4 = IO.Directory.CreateDirectory(IO.Path.Combine(served, "download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8")).FullName
-        IO.File.Copy(IO.Path.Combine(root, "stubs/DotNet4Installer/bin/Debug/net48/dotNetFx40_Client_x86_x64.exe"), IO.Path.Combine(dotNet4, "dotNetFx40_Client_x86_x64.exe"))
+        ServeAsDotNet4Installer(served, "stubs/DotNet4Installer/bin/Debug/net48/dotNetFx40_Client_x86_x64.exe")
         Dim programs = IO.Directory.CreateDirectory(IO.Path.Combine(served, "programs")).FullName
         IO.File.WriteAllBytes(IO.Path.Combine(programs, "DTISQLInstaller.exe"), {1, 2, 3})
         Dim approved As New KWHash(New Byte() {1, 2, 4})
@@ -73,8 +78,7 @@ Public Class LauncherTests
     <Fact>
     Public Sub FailedDotNet4InstallOffersTheReboot()
         ' A served program that writes no installation log stands for an installer that failed.
-        Dim dotNet4 = IO.Directory.CreateDirectory(IO.Path.Combine(dir, "served/download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8")).FullName
-        IO.File.Copy(IO.Path.Combine(root, "stubs/DTISQLInstaller/bin/Debug/net48/DTISQLInstaller.exe"), IO.Path.Combine(dotNet4, "dotNetFx40_Client_x86_x64.exe"))
+        ServeAsDotNet4Installer(IO.Path.Combine(dir, "served"), "stubs/DTISQLInstaller/bin/Debug/net48/DTISQLInstaller.exe")
         Dim shutdownLog = IO.Path.Combine(root, "stubs/Shutdown/bin/Debug/net48/shutdown.log")
         IO.File.Delete(shutdownLog)
 
