@@ -1,6 +1,6 @@
 ' Runs the real MelviDor.exe under Mono through stubs/start.sh, with the stand-ins from stubs/, as a
-' user does, or as start.sh runs it with the test's own download host. Needs a DISPLAY (the README's test command runs under xvfb-run), where xdotool answers
-' the launcher's message boxes.
+' user does, or as start.sh runs it with the test's own download host. Needs a DISPLAY (the README's
+' test command runs under xvfb-run), where xdotool answers the launcher's message boxes.
 Public Class LauncherTests
     Implements IDisposable
 
@@ -137,8 +137,11 @@ Public Class LauncherTests
     ' Clicks the window named text, again each second, until a window named shown is shown or, with
     ' no shown, until the clicked window is gone: a window just shown may not take a click yet.
     Private Sub Click(ByVal text As String, Optional ByVal shown As String = Nothing)
-        WaitUntil(Function() Windows(text).Any(), text)
-        Dim id = Windows(text).First()
+        Dim id As String = Nothing
+        WaitUntil(Function()
+                      id = Windows(text).FirstOrDefault()
+                      Return id IsNot Nothing
+                  End Function, text)
         WaitUntil(Function()
                       Process.Start("xdotool", String.Format("mousemove --window {0} 5 5 click 1", id)).WaitForExit()
                       Threading.Thread.Sleep(1000)
