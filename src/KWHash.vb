@@ -185,10 +185,9 @@ Public Class KWHash
                 End Select
 
                 Do Until fs.Position = fs.Length
-                    fs.Read(readBuffer, 0, readBuffer.Length)
-                    ' The whole buffer is hashed on every pass, whatever Read returned; stored
-                    ' chunk hashes only match if this stays the same.
-                    hash = hashManager.ComputeHash(readBuffer)
+                    ' Only the bytes read are hashed, so a short last chunk keeps the file's length.
+                    Dim bytesRead As Integer = fs.Read(readBuffer, 0, readBuffer.Length)
+                    hash = hashManager.ComputeHash(readBuffer, 0, bytesRead)
                     hashes.Add(hash)
                     Array.Clear(readBuffer, 0, bufferLength)
                 Loop

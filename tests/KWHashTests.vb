@@ -67,15 +67,15 @@ Public Class KWHashTests
         Dim bytes = IO.File.ReadAllBytes(path)
         Dim kw = Hashed(path, 1)
 
-        ' The last chunk is hashed as a whole buffer, its tail zero.
+        ' Each chunk is hashed as read, so the last one is half a buffer.
         Dim chunks(2)() As Byte
         For i = 0 To 2
-            Dim buffer(MiB - 1) As Byte
-            Array.Copy(bytes, i * MiB, buffer, 0, Math.Min(MiB, bytes.Length - i * MiB))
-            chunks(i) = New Security.Cryptography.SHA256Managed().ComputeHash(buffer)
+            chunks(i) = New Security.Cryptography.SHA256Managed().ComputeHash(bytes, i * MiB, Math.Min(MiB, bytes.Length - i * MiB))
         Next
         Assert.Equal(chunks, kw.LargeFileHashes)
         Assert.Equal(KWHash.Combine(chunks), kw.HashBytes)
+        ' Zero bytes appended within the last chunk make another file, with another hash.
+        Assert.False(Hashed(WriteFile("padded.bin", bytes.Concat(New Byte(9) {}).ToArray()), 1) = kw)
 
         Dim small = WriteFile("small.bin", {1, 2, 3})
         Assert.Throws(Of KWHashException)(Function() New KWHash(small, 1).GenerateHash())
