@@ -407,9 +407,9 @@ Public Class KWHash
 
     ''' <summary>
     ''' Layout, read back in the same order by LoadFromKWHBytes: signature (10), SHA type (1),
-    ''' large-mode flag (1), has-path flag (1), path length as Int32 (4), ASCII path, then either
-    ''' buffer size (Int32), hash count (Int32) and the chunk hashes, or the single hash. Int32
-    ''' values use BitConverter's machine byte order.
+    ''' large-mode flag (1), has-path flag (1), path length in bytes as Int32 (4), UTF-8 path, then
+    ''' either buffer size (Int32), hash count (Int32) and the chunk hashes, or the single hash.
+    ''' Int32 values use BitConverter's machine byte order.
     ''' </summary>
     Public Function SaveToFile(path As String) As Boolean
         Me.CheckDisposed()
@@ -426,13 +426,12 @@ Public Class KWHash
         ' VB string comparison treats Nothing as "", so a null path also writes flag 0 and length
         ' 0.
         Dim hasInputPath As Boolean = Me.InputFilePath <> ""
-        ' The character count equals the byte count because ASCII writes one byte per character.
-        Dim pathBytesLength As Integer = If(hasInputPath, Me.InputFilePath.Length, 0)
+        Dim pathBytesLength As Integer = If(hasInputPath, Encoding.UTF8.GetByteCount(Me.InputFilePath), 0)
         bytesToWrite.Add(Convert.ToByte(hasInputPath))
         bytesToWrite.AddRange(BitConverter.GetBytes(pathBytesLength))
 
         If hasInputPath Then
-            bytesToWrite.AddRange(ASCIIEncoding.ASCII.GetBytes(Me.InputFilePath))
+            bytesToWrite.AddRange(Encoding.UTF8.GetBytes(Me.InputFilePath))
         End If
 
         If Me.LargeFileMode Then
@@ -498,7 +497,7 @@ Public Class KWHash
             If hasInputFilepath AndAlso pathLength > 0 Then
                 Dim pathBytes As Byte() = New Byte(pathLength - 1) {}
                 ms.Read(pathBytes, 0, pathLength)
-                kw.InputFilePath = Encoding.ASCII.GetString(pathBytes)
+                kw.InputFilePath = Encoding.UTF8.GetString(pathBytes)
                 pathBytes = Nothing
             End If
 
@@ -634,7 +633,7 @@ Public Class KWHash
         ' CheckDisposed accepts Nothing, so it can run before the null check.
         KWHash.CheckDisposed(kwh)
 
-        If kwh Is Nothing Then
+        If kwh Is Nothing OrElse kwh.HashBytes Is Nothing Then
             Return ""
         End If
 
@@ -663,7 +662,7 @@ Public Class KWHash
     Public Shared Function ToBase64String(kwh As KWHash) As String
         KWHash.CheckDisposed(kwh)
 
-        If kwh Is Nothing Then
+        If kwh Is Nothing OrElse kwh.HashBytes Is Nothing Then
             Return ""
         End If
 
