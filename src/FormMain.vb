@@ -249,7 +249,7 @@ Public Class FormMain
             'download and launch .net 4 installer if it doesn't exist
 
             Dim URL As String, LocalPath As String, LocalLogPath As String
-            URL = "http://download.microsoft.com/download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8/dotNetFx40_Client_x86_x64.exe"
+            URL = "https://download.microsoft.com/download/5/6/2/562A10F9-C9F4-4313-A044-9C94E0A8FAC8/dotNetFx40_Client_x86_x64.exe"
             Dim selectedDownloadPath = Environment.ExpandEnvironmentVariables("%TEMP%")
 
             While Not IO.Directory.Exists(selectedDownloadPath)
@@ -406,7 +406,7 @@ Public Class FormMain
 
         'download Selvavo's installer from the network
 
-        Dim installerURL As String = "http://downloads.example/programs/DTISQLInstaller.exe"
+        Dim installerURL As String = "https://downloads.example/programs/DTISQLInstaller.exe"
         Dim localPath_Installer As String = Application.StartupPath & "\DTISQLInstaller.exe"
 
         log("Installer URL: " & installerURL)
@@ -421,7 +421,7 @@ Public Class FormMain
         Try
             Dim hashBytes As Byte()
             Using server As New Net.WebClient
-                hashBytes = server.DownloadData("http://downloads.example/programs/DTISQLInstaller.exe.kwh")
+                hashBytes = server.DownloadData("https://downloads.example/programs/DTISQLInstaller.exe.kwh")
                 log("download successful")
             End Using
             networkHash = KWHash.LoadFromKWHBytes(hashBytes)

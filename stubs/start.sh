@@ -33,9 +33,10 @@ fi
 pids=()
 cleanup() { [ ${#pids[@]} -eq 0 ] || kill "${pids[@]}" 2>/dev/null; rm -rf "$work"; }
 trap cleanup EXIT
+bash "$here/certs.sh" "$work" || exit 2
 
 port=$((20000 + RANDOM % 20000))
-mono "$here/DownloadServer/$out/DownloadServer.exe" "$port" "$served" > "$app/DownloadServer.log" 2>&1 &
+mono "$here/DownloadServer/$out/DownloadServer.exe" "$port" "$served" "$work/host.pfx" > "$app/DownloadServer.log" 2>&1 &
 pids+=($!)
 for _ in $(seq 50); do grep -q Listening "$app/DownloadServer.log" && break; sleep 0.2; done
 
@@ -52,5 +53,5 @@ fi
 mkdir -p "$work/temp"
 cd "$here/Shutdown/$out" || exit 2
 TEMP="$work/temp" TMPDIR="$work/temp" MONO_IOMAP=all MONO_REGISTRY_PATH="$reg" \
-  http_proxy="http://127.0.0.1:$port" mono "$app/MelviDor.exe"
+  XDG_CONFIG_HOME="$work/config" http_proxy="http://127.0.0.1:$port" mono "$app/MelviDor.exe"
 exit $?

@@ -56,11 +56,21 @@ Public Class LauncherTests
         IO.File.Copy(IO.Path.Combine(root, program), IO.Path.Combine(folder, "dotNetFx40_Client_x86_x64.exe"))
     End Sub
 
-    ' The test's own download host, which can hold the answers that the stand-in gives at once: the
-    ' .NET 4 installer's URL gets the installer stand-in's Content-Length and its first sent bytes, and
-    ' the connection is closed once all are sent; any other request, and a part sent, is held.
+    ' The test's own download host, which can hold the answers that the stand-in gives at once. Each
+    ' https URL comes as CONNECT, answered, then over TLS with stubs/certs.sh's certificate: the .NET 4
+    ' installer's URL gets the installer stand-in's Content-Length and its first sent bytes, and the
+    ' connection is closed once all are sent; any other request, and a part sent, is held.
     Private Sub Host(Optional ByVal sent As Integer = Integer.MaxValue)
         Dim installer = IO.File.ReadAllBytes(IO.Path.Combine(root, "stubs/DotNet4Installer/bin/Debug/net48/dotNetFx40_Client_x86_x64.exe"))
+        Process.Start("bash", String.Format("""{0}/stubs/certs.sh"" ""{1}""", root, dir)).WaitForExit()
+        Dim certificate As New Security.Cryptography.X509Certificates.X509Certificate2(IO.Path.Combine(dir, "host.pfx"), "")
+        Dim request = Function(stream As IO.Stream)
+                          Dim reader As New IO.StreamReader(stream, Text.Encoding.ASCII)
+                          Dim line = reader.ReadLine()
+                          Do Until String.IsNullOrEmpty(reader.ReadLine())
+                          Loop
+                          Return line.Split(" "c)(1)
+                      End Function
         listener.Start()
         Dim t As New Threading.Thread(
             Sub()
@@ -68,15 +78,18 @@ Public Class LauncherTests
                     Do
                         Dim client = listener.AcceptTcpClient()
                         held.Add(client)
-                        Dim reader As New IO.StreamReader(client.GetStream(), Text.Encoding.ASCII)
-                        Dim url = reader.ReadLine().Split(" "c)(1)
-                        Do Until String.IsNullOrEmpty(reader.ReadLine())
-                        Loop
+                        request(client.GetStream())
+                        Dim established = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+                        client.GetStream().Write(established, 0, established.Length)
+                        Dim tls As New Net.Security.SslStream(client.GetStream())
+                        tls.AuthenticateAsServer(certificate)
+                        Dim url = request(tls)
                         requests.Add(url)
                         If url.EndsWith("/dotNetFx40_Client_x86_x64.exe") Then
                             Dim head = Text.Encoding.ASCII.GetBytes(String.Format("HTTP/1.1 200 OK{0}Content-Length: {1}{0}{0}", vbCrLf, installer.Length))
-                            client.GetStream().Write(head, 0, head.Length)
-                            client.GetStream().Write(installer, 0, Math.Min(sent, installer.Length))
+                            tls.Write(head, 0, head.Length)
+                            tls.Write(installer, 0, Math.Min(sent, installer.Length))
+                            tls.Flush()
                             If sent >= installer.Length Then client.Close()
                         End If
                     Loop
@@ -105,6 +118,7 @@ Public Class LauncherTests
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("MONO_GC_PARAMS") = gcParams
         info.EnvironmentVariables("MONO_REGISTRY_PATH") = IO.Path.Combine(root, "stubs/registry")
+        info.EnvironmentVariables("XDG_CONFIG_HOME") = IO.Path.Combine(dir, "config")
         info.EnvironmentVariables("http_proxy") = "http://" & listener.LocalEndpoint.ToString()
         started.Add(Process.Start(info))
         Return started.Last()
@@ -197,6 +211,10 @@ Public Class LauncherTests
     <Fact>
     Public Sub FullRunInstallsThenSecondRunUsesTheVerifiedCopy()
         Assert.Equal(0, Launch())
+        ' Both hosts are reached over TLS only: an http URL would come as "GET http://...".
+        Assert.Contains("CONNECT download.microsoft.com:443", AppFile("DownloadServer.log"))
+        Assert.Contains("CONNECT downloads.example:443", AppFile("DownloadServer.log"))
+        Assert.DoesNotContain("GET http:", AppFile("DownloadServer.log"))
         Dim log = AppFile("MelviDor.log")
         Assert.Contains("Checking Installed Microsoft .NET versions ...", log)
         Assert.Contains(".NET 4.0 installation was successful.", log)
@@ -226,7 +244,7 @@ Public Class LauncherTests
         approved.SaveToFile(IO.Path.Combine(programs, "DTISQLInstaller.exe.kwh"))
 
         Assert.Equal(1, Launch(served:=served, answerAfter:="file is invalid"))
-        Assert.Contains("GET http://downloads.example/programs/DTISQLInstaller.exe HTTP", AppFile("DownloadServer.log"))
+        Assert.Contains("GET /programs/DTISQLInstaller.exe HTTP", AppFile("DownloadServer.log"))
         Assert.False(IO.File.Exists(IO.Path.Combine(app, "DTISQLInstaller.exe")))
     End Sub
 
