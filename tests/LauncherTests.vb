@@ -105,7 +105,8 @@ Public Class LauncherTests
     Private Function Start() As Process
         If Not IO.Directory.Exists(app) Then
             IO.Directory.CreateDirectory(app)
-            For Each file In IO.Directory.GetFiles(IO.Path.Combine(root, "src/bin/Debug/net48"))
+            ' The program's files alone, as start.sh copies them: a start.sh run leaves its log there.
+            For Each file In IO.Directory.GetFiles(IO.Path.Combine(root, "src/bin/Debug/net48")).Where(Function(f) f.EndsWith(".dll") OrElse f.Contains("MelviDor.exe"))
                 IO.File.Copy(file, IO.Path.Combine(app, IO.Path.GetFileName(file)))
             Next
         End If
