@@ -102,8 +102,11 @@ Public Class FormDownloadFile
             client.DownloadFileAsync(New Uri(Me.RemoteUrl), Me.DestinationPath)
         Catch ex As Exception
             MsgBox(ex.ToString)
-            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-            Me.Close()
+            Me.BeginInvoke(New MethodInvoker(
+                           Sub()
+                               Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
+                               Me.Close()
+                           End Sub))
             Exit Sub
         End Try
 
@@ -239,6 +242,10 @@ Public Class FormDownloadFile
 
     Private Sub OnTick(ByVal sender As Object, ByVal e As EventArgs)
         refreshPermitted = True
+    End Sub
+
+    Private Sub FormDownloadFile_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        refreshTimer.Dispose()
     End Sub
 
 End Class
