@@ -54,6 +54,7 @@ Public Class FormMain
         Dim t As New Threading.Thread(New Threading.ThreadStart(AddressOf Main))
         t.Name = "Main Worker Thread"
         t.IsBackground = True
+        t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
 
     End Sub
@@ -115,8 +116,10 @@ Public Class FormMain
                                         barr.Add("  " & versionname & "  " & versionText)
                                     End If
                                 End If
+                                objRegSubKey.Close()
                             Next
                         End If
+                        objRegKey.Close()
                     End If
                 Next
 
