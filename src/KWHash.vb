@@ -446,18 +446,18 @@ Public Class KWHash
             bytesToWrite.AddRange(Me.HashBytes)
         End If
 
-        Dim abort As Boolean = False
+        Dim written As Boolean = False
 
         ' Returns True only when the write succeeded; write errors give False instead of throwing.
         Try
             File.WriteAllBytes(path, bytesToWrite.ToArray())
-            abort = True
+            written = True
         Catch ex As Exception
-            abort = False
+            written = False
         End Try
 
         bytesToWrite = Nothing
-        Return abort
+        Return written
     End Function
 
     Public Shared Function LoadFromKWHFile(path As String) As KWHash
