@@ -215,7 +215,7 @@ Public Class KWHash
             Return False
         End If
 
-        For i As Integer = 0 To array1.GetUpperBound(0) Step 1
+        For i As Integer = 0 To array1.GetUpperBound(0)
             If array1(i) <> array2(i) Then
                 Return False
             End If
@@ -572,7 +572,7 @@ Public Class KWHash
         If Me.LargeFileMode Then
             sb.AppendLine("Large File Mode")
 
-            For i As Integer = 0 To Me.LargeFileHashes.Count - 1 Step 1
+            For i As Integer = 0 To Me.LargeFileHashes.Count - 1
                 sb.AppendLine(" - Hash # " & (i + 1))
 
                 Select Case format
@@ -580,7 +580,7 @@ Public Class KWHash
                         Dim bytes As Byte() = Me.LargeFileHashes.Item(i)
                         Dim indexLimit As Integer = bytes.GetUpperBound(0)
 
-                        For j As Integer = 0 To indexLimit Step 1
+                        For j As Integer = 0 To indexLimit
                             sb.Append(Convert.ToString(bytes(j), format))
                             If hasSep AndAlso j <> indexLimit Then sb.Append(separator)
                         Next
@@ -600,7 +600,7 @@ Public Class KWHash
                 Case ToStringFormats.Binary, ToStringFormats.Decimal, ToStringFormats.Hex
                     Dim indexLimit As Integer = Me.HashBytes.GetUpperBound(0)
 
-                    For j As Integer = 0 To indexLimit Step 1
+                    For j As Integer = 0 To indexLimit
                         sb.Append(Convert.ToString(Me.HashBytes(j), format))
                         If hasSep AndAlso j <> indexLimit Then sb.Append(separator)
                     Next
@@ -640,7 +640,7 @@ Public Class KWHash
         Dim sb As StringBuilder = New StringBuilder()
         Dim bytes As Byte() = kwh.HashBytes
 
-        For i As Integer = 0 To bytes.GetUpperBound(0) Step 1
+        For i As Integer = 0 To bytes.GetUpperBound(0)
             Dim b As Byte = bytes(i)
             sb.Append(b.ToString("X2"))
 
@@ -692,7 +692,7 @@ Public Class KWHash
                 Return False
             End If
 
-            For i As Integer = 0 To first.LargeFileHashes.Count - 1 Step 1
+            For i As Integer = 0 To first.LargeFileHashes.Count - 1
                 If Not CompareBytes(first.LargeFileHashes.Item(i), second.LargeFileHashes.Item(i)) Then
                     Return False
                 End If
