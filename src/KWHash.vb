@@ -198,7 +198,7 @@ Public Class KWHash
             Me.LargeFileHashes = hashes
             ' Example: a 10 MiB file with a 4 MiB buffer gives three SHA-256 chunk hashes, so
             ' HashBytes is 96 bytes.
-            Me.HashBytes = Me.Combine(hashes.ToArray())
+            Me.HashBytes = Combine(hashes.ToArray())
             hashes = Nothing
         Catch ex As Exception
             abort = True
@@ -271,7 +271,7 @@ Public Class KWHash
             End Using
 
             kw.LargeFileHashes = hashes
-            kw.HashBytes = kw.Combine(hashes.ToArray())
+            kw.HashBytes = Combine(hashes.ToArray())
         Else
             kw.HashBytes = content
         End If
@@ -521,7 +521,7 @@ Public Class KWHash
                 Next
 
                 kw.LargeFileHashes = hashList
-                kw.HashBytes = kw.Combine(hashList.ToArray())
+                kw.HashBytes = Combine(hashList.ToArray())
                 hashList = Nothing
             Else
                 Dim hashLength As Integer = kw.LengthBySHAType
