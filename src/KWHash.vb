@@ -310,19 +310,14 @@ Public Class KWHash
     End Function
 
     Public Shared Function LoadFromXMLFile(path As String) As KWHash
-        Dim kwh As KWHash
-
         ' FileMode.Open makes a missing file throw instead of being created.
         Using fs As FileStream = New FileStream(path, FileMode.Open)
-            kwh = DeserializeXml(fs)
+            Return DeserializeXml(fs)
         End Using
-
-        Return kwh
     End Function
 
     Public Shared Function LoadFromXMLFile(stream As Stream) As KWHash
-        Dim kwh As KWHash = DeserializeXml(stream)
-        Return kwh
+        Return DeserializeXml(stream)
     End Function
 
     ''' <summary>
