@@ -473,8 +473,8 @@ Public Class KWHash
         Dim kw As KWHash = New KWHash()
 
         Using ms As MemoryStream = New MemoryStream(bytes, False)
-            Dim signatureBytes As Byte() = New Byte(9) {}
-            ms.Read(signatureBytes, 0, 10)
+            Dim signatureBytes As Byte() = New Byte(FileSignature.Length - 1) {}
+            ms.Read(signatureBytes, 0, FileSignature.Length)
 
             If Not CompareBytes(signatureBytes, FileSignature) Then
                 Throw New KWHashException("File is not a valid KWH file")
