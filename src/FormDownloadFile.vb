@@ -172,7 +172,7 @@ Public Class FormDownloadFile
                     ' Case order matters, because values over 60 would also match the next case.
                     ' The value is in minutes, so 150 shows as 2 hour(s).
                     Case Is > 60
-                        LabelEstimatedTimeRemainingValue.Text = String.Concat((CType(TimeRemaining, Long) \ 60).ToString("0"), " hour(s)")
+                        LabelEstimatedTimeRemainingValue.Text = String.Concat((TimeRemaining \ 60).ToString("0"), " hour(s)")
 
                     Case Is >= 1
                         LabelEstimatedTimeRemainingValue.Text = TimeRemaining.ToString("0") & " minute(s)"

@@ -415,7 +415,7 @@ Public Class KWHash
 
         Dim bytesToWrite As List(Of Byte) = New List(Of Byte)
         bytesToWrite.AddRange(FileSignature)
-        bytesToWrite.Add(Convert.ToByte(CInt(Me.SHAType)))
+        bytesToWrite.Add(Convert.ToByte(Me.SHAType))
         bytesToWrite.Add(Convert.ToByte(Me.LargeFileMode))
 
         ' VB string comparison treats Nothing as "", so a null path also writes flag 0 and length
