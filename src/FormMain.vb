@@ -77,14 +77,14 @@ Public Class FormMain
         Dim InstallValue As String
         Dim objRegKey As Microsoft.Win32.RegistryKey
         Dim objRegSubKey As Microsoft.Win32.RegistryKey
-        Dim barr As List(Of String) = New List(Of String)
+        Dim frameworkVersions As List(Of String) = New List(Of String)
         Const mainKey As String = "SOFTWARE\Microsoft\NET Framework Setup\NDP\"
         Try
             Using pRegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(mainKey)
 
                 'this code scans for all registry key folders who's name begins with 'v'
                 'for each such folder (i.e. v2.0.50727) it will open it check for different possible registry values
-                'if any of the registry values are found the Frameworks data will be added to our barr list
+                'if any of the registry values are found the Frameworks data will be added to our frameworkVersions list
                 For Each subkey In pRegKey.GetSubKeyNames()
                     If subkey.StartsWith("v") Then
                         objRegKey = pRegKey.OpenSubKey(subkey)
@@ -93,9 +93,9 @@ Public Class FormMain
                         InstallValue = objRegKey.GetValue("Install", "").ToString
                         'if build no and SP no are available
                         If InstallValue = "" Then   'no install info, must be later
-                            barr.Add(subkey & "  " & versionText)
+                            frameworkVersions.Add(subkey & "  " & versionText)
                         ElseIf SPValue <> "" AndAlso InstallValue = "1" Then
-                            barr.Add(subkey & "  " & versionText & "  SP" + SPValue)
+                            frameworkVersions.Add(subkey & "  " & versionText & "  SP" + SPValue)
                         End If
                         If versionText = "" Then 'if no build no, take registry key name as build no and look deeper
                             For Each versionname In objRegKey.GetSubKeyNames()
@@ -106,14 +106,14 @@ Public Class FormMain
                                 End If
                                 InstallValue = objRegSubKey.GetValue("Install", "").ToString
                                 If InstallValue = "" Then  'no install info, must be later
-                                    barr.Add(subkey & "  " & versionText)
+                                    frameworkVersions.Add(subkey & "  " & versionText)
                                 Else
                                     If SPValue <> "" AndAlso InstallValue = "1" Then
                                         'if there is a Service Pack, take the version no. and SP
-                                        barr.Add("  " & versionname & "  " & versionText & "  SP" + SPValue)
+                                        frameworkVersions.Add("  " & versionname & "  " & versionText & "  SP" + SPValue)
                                     ElseIf InstallValue = "1" Then
                                         'if there is no SP, take the version no. only
-                                        barr.Add("  " & versionname & "  " & versionText)
+                                        frameworkVersions.Add("  " & versionname & "  " & versionText)
                                     End If
                                 End If
                                 objRegSubKey.Close()
@@ -134,11 +134,11 @@ Public Class FormMain
         UpdateProgressBar(1)
 
         'if no frameworks were detected, exit program
-        With barr
+        With frameworkVersions
             If .Count > 0 Then
                 Dim count = 0
                 Try
-                    For Each i As String In barr
+                    For Each i As String In frameworkVersions
                         Select Case i.Substring(0, 2).ToLower.Trim
                             Case "v2"
                                 DotNet2_Installed = True
@@ -159,13 +159,13 @@ Public Class FormMain
                                 'immediately after the v4 folder in the unsorted list
 
                                 'if another v4 ("Client") folder exists after the one found above
-                                If count + 1 >= barr.Count Then Continue For
+                                If count + 1 >= frameworkVersions.Count Then Continue For
 
                                 'and if it is not empty
-                                If Not barr(count + 1) Is Nothing Then
+                                If Not frameworkVersions(count + 1) Is Nothing Then
 
                                     'and if it's package title starts out as "Client"
-                                    If barr(count + 1).Trim.StartsWith("Client") Then
+                                    If frameworkVersions(count + 1).Trim.StartsWith("Client") Then
 
                                         'then .Net 4 is installed
                                         DotNet4_Installed = True
@@ -173,7 +173,7 @@ Public Class FormMain
                                     End If
 
                                     'and if it's title starts out as "Full"
-                                    If barr(count + 1).Trim.StartsWith("Full") Then
+                                    If frameworkVersions(count + 1).Trim.StartsWith("Full") Then
 
                                         'then .Net 4 is installed
                                         DotNet4_Installed = True
@@ -183,13 +183,13 @@ Public Class FormMain
                                 End If
 
                                 'if another v4 ("Full") folder exists after the ones found above
-                                If count + 2 >= barr.Count Then Continue For
+                                If count + 2 >= frameworkVersions.Count Then Continue For
 
                                 'and if it is not empty
-                                If Not barr(count + 2) Is Nothing Then
+                                If Not frameworkVersions(count + 2) Is Nothing Then
 
                                     'and if it's package title starts out as "Client"
-                                    If barr(count + 2).Trim.StartsWith("Client") Then
+                                    If frameworkVersions(count + 2).Trim.StartsWith("Client") Then
 
                                         'then .Net 4 is installed
                                         DotNet4_Installed = True
@@ -197,7 +197,7 @@ Public Class FormMain
                                     End If
 
                                     'and if it's title starts out as "Full"
-                                    If barr(count + 2).Trim.StartsWith("Full") Then
+                                    If frameworkVersions(count + 2).Trim.StartsWith("Full") Then
 
                                         'then .Net 4 is installed
                                         DotNet4_Installed = True
