@@ -166,7 +166,6 @@ Public Class KWHash
         ' The upper bound is LargeFileBufferSize, so the array holds LargeFileBufferSize + 1
         ' bytes, a whole number of MiB.
         Dim readBuffer As Byte() = New Byte(Me.LargeFileBufferSize) {}
-        Dim bufferLength As Integer = readBuffer.Length
         Dim hashes As List(Of Byte()) = New List(Of Byte())
         Dim hash As Byte()
 
@@ -189,7 +188,6 @@ Public Class KWHash
                     Dim bytesRead As Integer = fs.Read(readBuffer, 0, readBuffer.Length)
                     hash = hashManager.ComputeHash(readBuffer, 0, bytesRead)
                     hashes.Add(hash)
-                    Array.Clear(readBuffer, 0, bufferLength)
                 Loop
 
                 hashManager = Nothing
