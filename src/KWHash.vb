@@ -610,11 +610,6 @@ Public Class KWHash
 
     Public Function ToHexString(Optional separator As String = "") As String
         Me.CheckDisposed()
-
-        If Me.HashBytes Is Nothing Then
-            Return ""
-        End If
-
         Return KWHash.ToHexString(Me, separator)
     End Function
 
