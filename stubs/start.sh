@@ -42,7 +42,7 @@ for _ in $(seq 50); do grep -q Listening "$app/DownloadServer.log" && break; sle
 
 if [ -z "${DISPLAY:-}" ]; then
   n=99; while [ -e "/tmp/.X$n-lock" ]; do n=$((n + 1)); done
-  Xvfb ":$n" -screen 0 1024x768x24 >/dev/null 2>&1 &
+  Xvfb ":$n" -noreset -screen 0 1024x768x24 >/dev/null 2>&1 &
   pids+=($!)
   export DISPLAY=":$n"
   sleep 1
